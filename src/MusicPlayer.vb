@@ -857,7 +857,7 @@ Class MusicPlayer
                 .TextScaleWidth = 0.21F
                 .ForeColor = Color.White
                 .Text = HELPER_STRING
-                .H_6t()
+                .Draw()
             End With
         ElseIf hStopWatch.ElapsedMilliseconds > HINT_HIDE_AT Then
             If SHOW_HELEPR Then
@@ -898,7 +898,7 @@ Class MusicPlayer
                 ' minutes:seconds:milliseconds, so 65,004 ms gives "65004 ::::::::::: 1:5:4".
                 Dim startSpan As TimeSpan = TimeSpan.FromMilliseconds(PlayTime)
                 TimeHint.Text = "Your song starts from here:.~n~" & PlayTime & " ::::::::::: " & startSpan.Minutes & ":" & startSpan.Seconds & ":" & startSpan.Milliseconds
-                TimeHint.H_6t()
+                TimeHint.Draw()
             End If
             ' Each button has a latch flag. The action fires on the first tick the button is down,
             ' and the flag blocks repeats until a tick sees the button released.
@@ -1003,8 +1003,8 @@ Class MusicPlayer
             End If
             If ShowPlayList Then
                 TitleDrawString.TextWrapHeight = 0.88F
-                TitleDrawString.H_6t()
-                Global_Values.Hint.d6()
+                TitleDrawString.Draw()
+                Global_Values.Hint.Display()
                 If Not Game.Mouse.Enabled Then Game.Mouse.Enabled = True
                 ' The scroll inputs have no latch. Every tick on which the wheel reports a step
                 ' moves the selection one row.
@@ -1178,7 +1178,7 @@ Class MusicPlayer
                         HOVERING_ITEM = k
                         lastHovered = k
                     End If
-                    t.H_6t()
+                    t.Draw()
                     k += 1
                 Next
                 If hovered And Not MOUSE_HOVERING Then
@@ -1358,9 +1358,9 @@ Class MusicPlayer
                 HintString(0).EdgeColor = Color.FromArgb(HUD_GLOBAL_ALPHA, HintString(0).EdgeColor)
                 HintString(2).EdgeColor = Color.FromArgb(HUD_GLOBAL_ALPHA, HintString(2).EdgeColor)
                 If HUD_DRAW_SMALL Then
-                    HintString(0).H_6t()
-                    HintString(1).H_6t()
-                    HintString(2).H_6t()
+                    HintString(0).Draw()
+                    HintString(1).Draw()
+                    HintString(2).Draw()
                 End If
                 Dim mouseDeltaX As New GTA.Native.Pointer(GetType(Integer))
                 Dim mouseDeltaY As New GTA.Native.Pointer(GetType(Integer))

@@ -196,7 +196,7 @@ Public Class XMLContent
         SWEE = New System.Collections.ObjectModel.Collection(Of String)
         If files.Length > 0 Then
             For Each f As String In files
-                Dim fileName As String = f.Substring(f.LastIndexOf("\") + 1)
+                Dim fileName As String = IO.Path.GetFileName(f)
                 ' Skin files share this folder and end in _skin.xml (see ReadSkin), so any name
                 ' containing _SKIN in any case is kept out of the playlist list.
                 If fileName.ToUpper.Contains("_SKIN") Then
