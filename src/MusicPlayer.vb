@@ -1438,6 +1438,8 @@ Class MusicPlayer
             ' started lets the next call finish. The line runs only when IS_DEAD is False and
             ' cSongIndex is within G_STREAMS.
             If DISPOSING_Start Then IS_SAFE_FOR_DISPOSE = True
+            ' A Dispose begun by turning the radio off is finished here, on the tick after.
+            If IS_SAFE_FOR_DISPOSE And Not Initialized Then Dispose()
             If DrawMovie Then
                 If X_POS < 0.82F Then X_POS = X_POS + 0.01
                 If Y_POS > 0.23F Then Y_POS = Y_POS - 0.01

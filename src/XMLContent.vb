@@ -222,7 +222,7 @@ Public Class XMLContent
         Else
             PlayListName = SWEE(0)
             If (PIndex = -1) Then
-                sIndex = sIndex + 1
+                sIndex = 1
             End If
         End If
         ' After an automatic step this is one past the index just loaded, so loading SWEE(0)

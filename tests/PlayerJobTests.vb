@@ -1,0 +1,143 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>Jobs 4 to 18, each run from the start through the example host, as a player runs it.</summary>
+Public Class PlayerJobTests
+    ''' <summary>The radio on, its first song confirmed, and one tick.</summary>
+    Private Const RadioOn As String = ConfirmOne & "; key PrintScreen; tick"
+    Private Const Selected As String = "255, 165, 0, 120)"
+    Private Const Playing As String = "0, 128, 0, 120)"
+    Private Const Hovered As String = "128, 128, 128, 120)"
+
+    ''' <summary>The text of the row drawn right after the bar of this colour, Nothing without one.</summary>
+    Private Shared Function RowWithBar(ByVal Lines As String(), ByVal Colour As String) As String
+        Dim Bar As Integer = Array.FindIndex(Lines, Function(l) l.StartsWith(RectName) AndAlso l.EndsWith(Colour))
+        If Bar < 0 Then Return Nothing
+        Dim Row As String = Lines.Skip(Bar).First(Function(l) l.StartsWith(DrawName))
+        Return New Output(Row).Texts(0)(0)
+    End Function
+
+    Private Shared Function Song(ByVal Name As String, ByVal Start As Integer) As String
+        Return PlaySongName & "(""" & Name & """, " & Start & ")"
+    End Function
+
+    Private Shared Function FirstSong(ByVal Lines As String()) As String
+        Return Lines.First(Function(l) l.StartsWith(PlaySongName))
+    End Function
+
+    <Fact>
+    Public Sub PlaylistScreenShowsItsRowsAndBarsAndTogglesBack()
+        Dim Skin As String = File.ReadAllText(Path.Combine(GameFolder(), "scripts/radio/rock_skin.xml"))
+        Dim Game As String = NewGame("scripts/radio/rock_skin.xml", Skin.Replace("<skin>", "<skin><GUI_ENABLE_CAM>1</GUI_ENABLE_CAM>"))
+        File.Delete(Path.Combine(Game, "scripts/radio/jazz.xml"))
+        Dim o As Output = Run(RadioOn & "; key O; wheel -127; mouse 0.2 0.31; key O", Game)
+        Assert.Contains(CameraName & "(0, 25, -90, 2, 0, 0, 7777887)", o(4))
+        Dim Shown As String() = o(6)
+        Assert.Contains(RectName & "(0.5, 0.5, 1, 1, 0, 0, 0, 160)", Shown)
+        Assert.Contains(Shown, Function(l) l.StartsWith(SpriteName & "(5, 0.5, 0.5, 1, 1, "))
+        Assert.Equal(5, Shown.Count(Function(l) l.StartsWith(SpriteName) AndAlso l.EndsWith(", 255, 255, 255, 31)")))
+        Assert.Equal("~y~Parrot Radio - Rock", o.Texts(6)(0))
+        Assert.Equal("~m~The Parrots - Opening Flight", RowWithBar(Shown, Playing))
+        Assert.Equal("~w~The Parrots - Harbour Lights", RowWithBar(Shown, Selected))
+        Assert.Equal("~w~Stone Gulls - Night Drive", RowWithBar(Shown, Hovered))
+        Assert.Contains("DISPLAY_HUD(True)", o(7))
+        Assert.Contains(CameraName & "(0, 0, 0, 2, 0, 0, 0)", o(7))
+        Assert.DoesNotContain(RectName & "(0.5, 0.5, 1, 1, 0, 0, 0, 160)", o(7).SkipWhile(Function(l) l <> "DISPLAY_HUD(True)"))
+    End Sub
+
+    <Fact>
+    Public Sub WheelMovesTheSelectionWrapsAndTheRowsFollow()
+        Dim o As Output = Run(RadioOn & "; key O; wheel 127; wheel -127; wheel -127")
+        Assert.Equal({"~r~Galta - Last Call - Live", "~m~The Parrots - Opening Flight", "~w~The Parrots - Harbour Lights"}, o.Texts(5).Skip(2).Take(3))
+        Assert.Equal("~r~Galta - Last Call - Live", RowWithBar(o(5), Selected))
+        Assert.Equal("~m~The Parrots - Opening Flight", RowWithBar(o(6), Selected))
+        Assert.Equal("~w~The Parrots - Harbour Lights", RowWithBar(o(7), Selected))
+        Assert.Equal("~m~The Parrots - Opening Flight", RowWithBar(o(7), Playing))
+    End Sub
+
+    <Fact>
+    Public Sub ClickOnARowAsksForThatSongAndSelectsIt()
+        Dim o As Output = Run(RadioOn & "; key O; mouse 0.2 0.26; " & ConfirmOne & "; click")
+        Assert.Equal(StopMusicName & "()", o(7).First(Function(l) l.StartsWith(StopMusicName)))
+        Assert.Equal(Song("PARROT_ROCK_HARBOUR", 0), FirstSong(o(7)))
+        Assert.Equal("~m~The Parrots - Harbour Lights", RowWithBar(o(7).Skip(1).SkipWhile(Function(l) Not l.StartsWith(PlaySongName)).ToArray(), Selected))
+    End Sub
+
+    <Fact>
+    Public Sub PlayButtonAsksForTheSelectedSongFromItsStart()
+        Dim o As Output = Run(RadioOn & "; key O; wheel -127; wheel -127; " & ConfirmOne & "; joy 512")
+        Assert.Equal(Song("PARROT_ROCK_NIGHT_DRIVE", 2500), FirstSong(o(8)))
+    End Sub
+
+    <Fact>
+    Public Sub NextSongButtonStopsAndAsksForTheNextSong()
+        Dim o As Output = Run(RadioOn & "; " & ConfirmOne & "; joy 32")
+        Assert.Equal({StopMusicName & "()", StopMusicName & "()"}, o(5).Skip(3).Take(2))
+        Assert.Equal(Song("PARROT_ROCK_HARBOUR", 0), FirstSong(o(5)))
+    End Sub
+
+    <Fact>
+    Public Sub SeekGoesFiveSecondsForwardAndBackStoppingAtTheStart()
+        Dim o As Output = Run("answer " & PlayTimeName & " 30000; " & RadioOn & "; " & ConfirmOne & "; joy 2; answer " & PlayTimeName & " 3000; tick; " & ConfirmOne & "; joy 4")
+        Assert.Equal(Song("PARROT_ROCK_OPENING", 35000), FirstSong(o(6)))
+        Assert.Equal(Song("PARROT_ROCK_OPENING", 1500), FirstSong(o(10)))
+    End Sub
+
+    <Fact>
+    Public Sub NextAndPreviousPlaylistWrapAndLoadTheirSkins()
+        Dim Game As String = NewGame()
+        Dim Lists As String() = Playlists(Game)
+        Dim o As Output = Run("key PrintScreen; tick; key NumPad6; tick; key NumPad6; tick; key NumPad4", Game)
+        Dim Second As String = If(Lists(1) = "jazz.xml", "Jazz", "Rock")
+        Dim First As String = If(Lists(0) = "jazz.xml", "Jazz", "Rock")
+        Assert.Contains("GET_STRING_WIDTH(""~y~Parrot Radio - " & Second & """)", o(3))
+        Assert.Contains(If(Second = "Jazz", "PARROT_JAZZ_BLUE_HOUR", "PARROT_ROCK_OPENING"), FirstSong(o(3)))
+        Assert.Contains("GET_STRING_WIDTH(""~y~Parrot Radio - " & First & """)", o(5))
+        Assert.Contains("GET_STRING_WIDTH(""~y~Parrot Radio - " & Second & """)", o(7))
+    End Sub
+
+    <Fact>
+    Public Sub HideKeyHidesThePlaylistAndTheHud()
+        Dim o As Output = Run(RadioOn & "; key O; tick; key M; tick")
+        Assert.Equal({"Player.CanControlCharacter = True", "DISPLAY_HUD(False)", "DISPLAY_RADAR(False)"}, o(6).SkipWhile(Function(l) Not l.StartsWith("Player.")).Take(3))
+        Assert.Equal({"Player.CanControlCharacter = True", "Ped.FreezePosition = True"}, o(6).Skip(o(6).Length - 2))
+        Assert.DoesNotContain(RectName & "(0.5, 0.5, 1, 1, 0, 0, 0, 160)", o(7))
+    End Sub
+
+    <Fact>
+    Public Sub SmallButtonPausesAndResumesWhereItStopped()
+        Dim o As Output = Run("answer " & PlayTimeName & " 42000; " & RadioOn & "; mouse 0.86 0.125; click; tick; " & ConfirmOne & "; click")
+        Assert.Contains(StopMusicName & "()", o(6))
+        Assert.DoesNotContain(o(7), Function(l) l.StartsWith(PlaySongName))
+        Assert.Equal(Song("PARROT_ROCK_OPENING", 42000), FirstSong(o(9)))
+    End Sub
+
+    <Fact>
+    Public Sub PauseKeyShowsThePositionAndResumesFromIt()
+        Dim o As Output = Run("answer " & PlayTimeName & " 65004; " & RadioOn & "; key Pause; tick; " & ConfirmOne & "; key Pause; tick")
+        Assert.Contains(StopMusicName & "()", o(5))
+        Assert.Equal({"Write down this number.", "Your song starts from here:.~n~65004 ::::::::::: 1:5:4"}, o.Texts(6).Take(2))
+        Assert.Equal(Song("PARROT_ROCK_OPENING", 65004), FirstSong(o(8)))
+        Assert.Equal({"Player.CanControlCharacter = True", "Mouse.Enabled = False", CameraName & "(0, 0, 0, 2, 0, 0, 0)"}, o(8).Skip(o(8).Length - 3))
+        Assert.DoesNotContain(o.Texts(9), Function(t) t.StartsWith("Your song"))
+    End Sub
+
+    <Fact>
+    Public Sub HelpShowsTheBindingsForTenSecondsWithItsSound()
+        Dim o As Output = Run("key F1; tick; tick 680")
+        Assert.Equal("PLAY_SOUND_FRONTEND(1, ""FRONTEND_OTHER_INFO"")", o(1).Last())
+        Assert.Equal({"Press KEY O for playlist~n~Press JOY_9 to play"}, o.Texts(2))
+        Dim Later As String() = o(3)
+        Dim Stopped As Integer = Array.IndexOf(Later, "STOP_SOUND(1)")
+        Assert.True(Stopped > 0)
+        Assert.Equal(1, Later.Count(Function(l) l = "STOP_SOUND(1)"))
+        Assert.DoesNotContain(Later.Skip(Stopped), Function(l) l.StartsWith(DrawName))
+    End Sub
+
+    <Fact>
+    Public Sub F9RegistersWithAudioAndF10SilencesTheGameRadio()
+        Dim o As Output = Run("key F9; key F10")
+        Assert.Equal("REGISTER_SCRIPT_WITH_AUDIO(1)", o(1).Last())
+        Assert.Equal({"DISABLE_FRONTEND_RADIO(1)", "MUTE_GAMEWORLD_AND_POSITIONED_RADIO_FOR_TV(1)", "MUTE_POSITIONED_RADIO(1)", "FREEZE_RADIO_STATION(""SAN_JUAN_SOUNDS"")", "RETUNE_RADIO_TO_STATION_NAME(""SAN_JUAN_SOUNDS"")", "RETUNE_RADIO_UP(1)"}, o(2).Skip(3))
+    End Sub
+End Class
