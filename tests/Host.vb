@@ -12,6 +12,8 @@ Public Module Host
     Public Const StopMusicName As String = "3bacb81a87b4011ed8a01f3729e6026a95c8e325a00cfccf072f93ee9c4b3e80"
     ''' <summary>The last call of DrawString.Draw and Hint.Display, with the position and the text.</summary>
     Public Const DrawName As String = "daa39239f20a585f227dc7b39bbfdac3941ce10cb98eac2525b015ae9c90af14320d38fe262c84e4c9552fbcb1f85ec3bc283dc28d9fd875306676ffe14cbe3eac7609b7cd55e6fdee03894c82db8522"
+    ''' <summary>DrawString.Draw's hidden call with the text's colour, its alpha fourth.</summary>
+    Public Const ColourName As String = "9db50df5380323b345eb6bbe87e115cc6342adb1d4f17ebeafcf48481a6bad25"
     ''' <summary>MainLoop's hidden call for the overlay, the bars and the boxes.</summary>
     Public Const RectName As String = "c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"
     ''' <summary>MainLoop's hidden call for the background, the particles and the small button.</summary>
@@ -68,7 +70,7 @@ Public Module Host
 
     ''' <summary>The playlists of a game folder in the order that the host lists them, skins left out.</summary>
     Public Function Playlists(ByVal Game As String) As String()
-        Return Directory.GetFiles(Path.Combine(Game, "scripts", "radio")).Select(Function(f) Path.GetFileName(f)).Where(Function(f) Not f.ToUpper().Contains("_SKIN")).ToArray()
+        Return Directory.GetFiles(Path.Combine(Game, "scripts", "radio")).Select(Function(f) Path.GetFileName(f)).Where(Function(f) Not f.ToUpper().Contains("_SKIN") AndAlso f.ToLower().Contains(".xml")).ToArray()
     End Function
 End Module
 

@@ -140,4 +140,81 @@ Public Class PlayerJobTests
         Assert.Equal("REGISTER_SCRIPT_WITH_AUDIO(1)", o(1).Last())
         Assert.Equal({"DISABLE_FRONTEND_RADIO(1)", "MUTE_GAMEWORLD_AND_POSITIONED_RADIO_FOR_TV(1)", "MUTE_POSITIONED_RADIO(1)", "FREEZE_RADIO_STATION(""SAN_JUAN_SOUNDS"")", "RETUNE_RADIO_TO_STATION_NAME(""SAN_JUAN_SOUNDS"")", "RETUNE_RADIO_UP(1)"}, o(2).Skip(3))
     End Sub
+
+    ''' <summary>A playlist of songs F_X_S0, F_X_S1… with these flags, starting at 100, 200… ms.</summary>
+    Friend Shared Function FlaggedPlaylist(ParamArray Flags() As String) As String
+        Dim Xml As String = "<playlist>"
+        For i As Integer = 0 To Flags.Length - 1
+            Xml &= "<rootbank>f</rootbank><rpf>x</rpf><sound>s" & i & "</sound><title>A - S" & i & "</title><time>" & (i + 1) * 100 & "</time><flags>" & Flags(i) & "</flags>"
+        Next
+        Return Xml & "</playlist>"
+    End Function
+
+    <Fact>
+    Public Sub SongOutsideItsWeatherIsSkippedWithAMessage()
+        Dim Game As String = NewGame("scripts/radio/rock.xml", FlaggedPlaylist("3", "-1"))
+        File.Delete(Path.Combine(Game, "scripts/radio/jazz.xml"))
+        Dim o As Output = Run("weather 1; key PrintScreen; tick", Game)
+        Assert.DoesNotContain(o(2), Function(l) l.StartsWith(PlaySongName))
+        Assert.Equal(Song("F_X_S1", 200), FirstSong(o(3)))
+        Assert.Contains("Not available at this time.", o.Texts(3))
+    End Sub
+
+    <Fact>
+    Public Sub ConfigRebindsTheKeysAndAnUnknownValueIsNeverPressed()
+        Dim Config As String = "[NAVIGATION]" & vbLf & "BUTTON_DISPOSE=KEY_80" & vbLf & "BUTTON_PLAYLIST=MOUSE_LEFT" & vbLf & "BUTTON_NEXTSONG=JOY_X" & vbLf
+        Dim o As Output = Run("key PrintScreen; tick; key P; tick; click; joy 32", NewGame("scripts/parrotradio.config", Config))
+        Assert.DoesNotContain(o(1).Concat(o(2)), Function(l) l.StartsWith(PlaySongName))
+        Assert.Contains(o(3), Function(l) l.StartsWith(PlaySongName))
+        Assert.Contains(RectName & "(0.5, 0.5, 1, 1, 0, 0, 0, 160)", o(5))
+        Assert.DoesNotContain(StopMusicName & "()", o(6))
+    End Sub
+
+    <Fact>
+    Public Sub HintShowsTimeArtistAndSongThenFadesThenSlidesAway()
+        Dim Game As String = NewGame()
+        Dim o As Output = Run("answer " & PlayTimeName & " 65004; " & RadioOn & "; key O; tick; key O; tick 330", Game)
+        Dim Rock As Boolean = Playlists(Game)(0) = "rock.xml"
+        Assert.Equal({"~w~01:05:004"}, o.Texts(6).Where(Function(t) t.Contains(":")))
+        Assert.Equal(If(Rock, {"~y~Now playing", "~g~The Parrots", "~w~Opening Flight"}, {"~y~Now playing", "~w~Lia Trio", "~w~Blue Hour"}), o.Texts(6).Skip(o.Texts(6).Length - 3))
+        Dim Alphas As New List(Of Integer), Ys As New List(Of Single)
+        Dim Lines As String() = o(8)
+        For i As Integer = 0 To Lines.Length - 1
+            If Lines(i).StartsWith(DrawName) AndAlso Lines(i).EndsWith("""~y~Now playing"")") Then
+                Ys.Add(Single.Parse(Lines(i).Split(","c)(1), Globalization.CultureInfo.InvariantCulture))
+                Dim Colour As String = Lines.Take(i).Last(Function(l) l.StartsWith(ColourName))
+                Alphas.Add(CInt(Colour.Split(","c)(3)))
+            End If
+        Next
+        Dim Fading As Integer = Alphas.FindIndex(Function(a) a < 255)
+        Dim Sliding As Integer = Ys.FindIndex(Function(y) y <> Ys(0))
+        Assert.True(Fading > 0 AndAlso Sliding > Fading)
+        Assert.Equal(0, Alphas.Last())
+        Assert.True(If(Rock, Ys.Last() < Ys(0), Ys.Last() > Ys(0)))
+    End Sub
+
+    <Fact>
+    Public Sub FlagsMatchTheWeatherHourAndMinuteExactly()
+        Dim Game As String = NewGame("scripts/radio/rock.xml", FlaggedPlaylist("3:14:30", "3:14", "3", "x"))
+        File.Delete(Path.Combine(Game, "scripts/radio/jazz.xml"))
+        For Each Case1 As String() In {({"weather 3; time 14 30", "S0"}), ({"weather 3; time 14 31", "S1"}), ({"weather 3; time 15 0", "S2"}), ({"weather 1; time 14 30", "S3"})}
+            Dim o As Output = Run(Case1(0) & "; key PrintScreen; tick 4", Game)
+            Assert.Contains("""F_X_" & Case1(1) & """", FirstSong(o.Sections.SelectMany(Function(l) l).ToArray()))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PlayingTheLastSongPreparesTheFirst()
+        Dim o As Output = Run(RadioOn & "; key O; wheel 127; " & ConfirmOne & "; joy 512")
+        Assert.Equal({Song("PARROT_ROCK_LAST_CALL", 4000), Song("PARROT_ROCK_OPENING", 1500)}, o(7).Where(Function(l) l.StartsWith(PlaySongName)).Distinct())
+    End Sub
+
+    <Fact>
+    Public Sub HintSplitsTheTitleAtItsLastDash()
+        Dim Game As String = NewGame("scripts/radio/rock.xml", "<p><sound>a</sound><title>A - B - C</title><sound>b</sound><title>Solo</title></p>")
+        File.Delete(Path.Combine(Game, "scripts/radio/jazz.xml"))
+        Dim o As Output = Run(RadioOn & "; " & ConfirmOne & "; joy 32", Game)
+        Assert.Equal({"A - B", "~w~C"}, o.Texts(3).Skip(1).Take(2))
+        Assert.Equal({"Solo", "~w~Solo"}, o.Texts(5).Skip(1).Take(2))
+    End Sub
 End Class
