@@ -37,8 +37,8 @@ Public Class XMLContent
         Private Declare Function WritePrivateProfileString Lib "kernel32.dll" _
         Alias "WritePrivateProfileStringA" ( _
         ByVal lpApplicationName As String, _
-        ByVal lpKeyName As String, _
-        ByVal lpString As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, _
         ByVal lpFileName As String) _
         As Integer
 
@@ -112,7 +112,7 @@ Public Class XMLContent
             As Boolean
 
             Return (GetPrivateProfileInt(Section, _
-                Key, [Default], strFilename) = 1)
+                Key, Convert.ToInt32([Default]), strFilename) = 1)
         End Function
 
         Public Sub WriteString( _
@@ -140,7 +140,7 @@ Public Class XMLContent
             ByVal Key As String, _
             ByVal Value As Boolean)
 
-            WriteString(Section, Key, CInt(Value))
+            WriteString(Section, Key, Convert.ToInt32(Value))
             Flush()
         End Sub
 
