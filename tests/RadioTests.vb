@@ -32,13 +32,16 @@ Public Class RadioTests
     <Fact>
     Public Sub RadioOffStopsAndDisposesAndTheNextOnTakesTheNextPlaylist()
         Dim Game As String = NewGame()
-        Dim o As Output = Run("key PrintScreen; tick; key PrintScreen; tick; key PrintScreen", Game)
+        Dim o As Output = Run("key PrintScreen; tick; key PrintScreen; tick; key PrintScreen; tick; key PrintScreen; tick; tick", Game)
         Dim Off As String() = o(3)
         Dim Stopped As Integer = Array.IndexOf(Off, StopMusicName & "()")
         Assert.True(Stopped > 0)
         Assert.Equal({"Player.CanControlCharacter = True", "Mouse.Enabled = False", CameraName & "(0, 0, 0, 2, 0, 0, 0)"}, Off.Skip(Off.Length - 4).Take(3))
         Assert.Contains(Off.Skip(Stopped), Function(l) l.StartsWith("REMOVE_TXD("))
-        Assert.Equal({"> tick", "HAS_SOUND_FINISHED(0)", "RELEASE_SOUND_ID(0)"}, o(4))
+        Dim Blank As String() = {"> tick", "HAS_SOUND_FINISHED(0)", "RELEASE_SOUND_ID(0)"}
+        Assert.Equal(Blank, o(4))
         Assert.Contains(PlaySongName & FirstSongs(Playlists(Game)(1)), o(5))
+        Assert.Contains(StopMusicName & "()", o(7))
+        Assert.Equal(Blank, o(9))
     End Sub
 End Class
