@@ -102,6 +102,11 @@ Public Class Output
 
     ''' <summary>The texts that DrawString.Draw and Hint.Display put on screen in the n-th command.</summary>
     Public Function Texts(ByVal n As Integer) As String()
-        Return Sections(n).Where(Function(l) l.StartsWith(DrawName)).Select(Function(l) l.Substring(l.IndexOf("""STRING"", ") + 11).TrimEnd(")"c).Trim(""""c)).ToArray()
+        Return Sections(n).Where(Function(l) l.StartsWith(DrawName)).Select(AddressOf TextOf).ToArray()
+    End Function
+
+    ''' <summary>The text that one call of DrawName puts on screen.</summary>
+    Public Shared Function TextOf(ByVal Line As String) As String
+        Return Line.Substring(Line.IndexOf("""STRING"", ") + 11).TrimEnd(")"c).Trim(""""c)
     End Function
 End Class

@@ -13,8 +13,7 @@ Public Class PlayerJobTests
     Private Shared Function RowWithBar(ByVal Lines As String(), ByVal Colour As String) As String
         Dim Bar As Integer = Array.FindIndex(Lines, Function(l) l.StartsWith(RectName) AndAlso l.EndsWith(Colour))
         If Bar < 0 Then Return Nothing
-        Dim Row As String = Lines.Skip(Bar).First(Function(l) l.StartsWith(DrawName))
-        Return New Output(Row).Texts(0)(0)
+        Return Output.TextOf(Lines.Skip(Bar).First(Function(l) l.StartsWith(DrawName)))
     End Function
 
     Private Shared Function Song(ByVal Name As String, ByVal Start As Integer) As String
@@ -58,7 +57,7 @@ Public Class PlayerJobTests
     <Fact>
     Public Sub ClickOnARowAsksForThatSongAndSelectsIt()
         Dim o As Output = Run(RadioOn & "; key O; mouse 0.2 0.26; " & ConfirmOne & "; click")
-        Assert.Equal(StopMusicName & "()", o(7).First(Function(l) l.StartsWith(StopMusicName)))
+        Assert.Contains(StopMusicName & "()", o(7))
         Assert.Equal(Song("PARROT_ROCK_HARBOUR", 0), FirstSong(o(7)))
         Assert.Equal("~m~The Parrots - Harbour Lights", RowWithBar(o(7).Skip(1).SkipWhile(Function(l) Not l.StartsWith(PlaySongName)).ToArray(), Selected))
     End Sub
@@ -197,9 +196,9 @@ Public Class PlayerJobTests
     Public Sub FlagsMatchTheWeatherHourAndMinuteExactly()
         Dim Game As String = NewGame("scripts/radio/rock.xml", FlaggedPlaylist("3:14:30", "3:14", "3", "x"))
         File.Delete(Path.Combine(Game, "scripts/radio/jazz.xml"))
-        For Each Case1 As String() In {({"weather 3; time 14 30", "S0"}), ({"weather 3; time 14 31", "S1"}), ({"weather 3; time 15 0", "S2"}), ({"weather 1; time 14 30", "S3"})}
-            Dim o As Output = Run(Case1(0) & "; key PrintScreen; tick 4", Game)
-            Assert.Contains("""F_X_" & Case1(1) & """", FirstSong(o.Sections.SelectMany(Function(l) l).ToArray()))
+        For Each Scenario As String() In {({"weather 3; time 14 30", "S0"}), ({"weather 3; time 14 31", "S1"}), ({"weather 3; time 15 0", "S2"}), ({"weather 1; time 14 30", "S3"})}
+            Dim o As Output = Run(Scenario(0) & "; key PrintScreen; tick 4", Game)
+            Assert.Contains("""F_X_" & Scenario(1) & """", FirstSong(o.Text.Split(ChrW(10))))
         Next
     End Sub
 
