@@ -40,11 +40,10 @@ Namespace GTA
     Public Class Timer
         Private Shared ReadOnly Timers As New List(Of Timer)
         Private Running As Boolean
-        Public Property Interval As Integer
         Public Event Tick As EventHandler
 
+        ''' <summary>The host ticks every started timer once a frame, whatever its interval.</summary>
         Public Sub New(ByVal Interval As Integer)
-            Me.Interval = Interval
             Timers.Add(Me)
         End Sub
 
