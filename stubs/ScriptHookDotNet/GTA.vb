@@ -133,29 +133,18 @@ Namespace GTA
     End Class
 
     Public Class Player
-        Private mCanControl As Boolean = True
         Public ReadOnly Property Character As New Ped
 
-        Public Property CanControlCharacter As Boolean
-            Get
-                Return mCanControl
-            End Get
+        Public WriteOnly Property CanControlCharacter As Boolean
             Set(ByVal value As Boolean)
-                mCanControl = value
                 Native.Function.Record("Player.CanControlCharacter = " & value)
             End Set
         End Property
     End Class
 
     Public Class Ped
-        Private mFrozen As Boolean
-
-        Public Property FreezePosition As Boolean
-            Get
-                Return mFrozen
-            End Get
+        Public WriteOnly Property FreezePosition As Boolean
             Set(ByVal value As Boolean)
-                mFrozen = value
                 Native.Function.Record("Ped.FreezePosition = " & value)
             End Set
         End Property
