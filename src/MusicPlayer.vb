@@ -887,7 +887,7 @@ Class MusicPlayer
             End If
             If ShowTimeHint Then
                 Native.Function.Call(OpenRPF("c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"), 0.5, 0.5, 1.0F, 1.0F, CInt(HUD_PLAYLIST_COLOR_OVERLAY.R), CInt(HUD_PLAYLIST_COLOR_OVERLAY.G), CInt(HUD_PLAYLIST_COLOR_OVERLAY.B), HUD_PLAYLIST_COLOR_OVERLAY_TRANSPARENCY)
-                Native.Function.Call(OpenRPF("c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"), 0.5, 0.5, 1.0F, 0.2F, CInt(HUD_PLAYLIST_PLAYING_COLOR.R), CInt(HUD_PLAYLIST_PLAYING_COLOR.G), CInt(HUD_PLAYLIST_COLOR_OVERLAY.B), 32)
+                Native.Function.Call(OpenRPF("c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"), 0.5, 0.5, 1.0F, 0.2F, CInt(HUD_PLAYLIST_PLAYING_COLOR.R), CInt(HUD_PLAYLIST_PLAYING_COLOR.G), CInt(HUD_PLAYLIST_PLAYING_COLOR.B), 32)
                 TimeHint.PositionX = CInt(Game.Resolution.Width / 100 * 44)
                 TimeHint.PositionY = CInt(Game.Resolution.Height / 2)
                 TimeHint.TextScaleHeight = 0.36F
@@ -1567,10 +1567,9 @@ Class MusicPlayer
                 Else
                     startAt = StartFrom
                 End If
-                ' PlaySong returns an Integer, and the Boolean is combined with it bitwise, with
-                ' True counting as -1. The block runs when the returned value is nonzero and
-                ' DoNotAutoPlay is False.
-                If PlaySong(songName, startAt) And Not DoNotAutoPlay Then
+                ' The block runs when PlaySong returns a positive value and DoNotAutoPlay is
+                ' False. Its -1 (no stream name) and the game's 0 are failures.
+                If PlaySong(songName, startAt) > 0 And Not DoNotAutoPlay Then
                     OpenDialog(songName)
                     isPlaying = True
                     result = 1

@@ -140,7 +140,7 @@ Public Module Pigeon
                 sb.Clear()
             End Using
         Catch e As Exception
-
+            sb.Clear()
         End Try
     End Sub
 
@@ -535,7 +535,7 @@ Public Module Pigeon
         Public Const JOY_BUTTON_RIGHT_2 As Integer = (1 << 5)
         Public Const JOY_BUTTON_LEFT_1 As Integer = (1 << 6)
         Public Const JOY_BUTTON_RIGHT_1 As Integer = (1 << 7)
-        Public Const JOY_BUTTON_START As Integer = (1 << 9)
+        Public Const JOY_BUTTON_START As Integer = (1 << 8)
         Public Const JOY_BUTTON_SELECT As Integer = (1 << 9)
         Public Const JOY_BUTTON8 As Integer = (1 << 10)
 
@@ -583,7 +583,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
         End Function
 
         Public Sub NewStart(ByVal sender As Object, ByVal e As EventArgs) Handles JoyPadTimer.Tick
-            joyGetPosEx(0, joy)
+            joyGetPosEx(JoyPadID, joy)
             HandleJoyPadInput(joy)
         End Sub
 
@@ -733,9 +733,9 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                     RaiseEvent DPad(0, True)
                     RaiseEvent DPad(1, True)
                 Case 9000
-                    LeftPressed = True
+                    LeftPressed = False
                     UpPressed = False
-                    RightPressed = False
+                    RightPressed = True
                     DownPressed = False
                     ClearedAll = False
                     RaiseEvent DPad(1, True)
@@ -761,9 +761,9 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                     ClearedAll = False
                     RaiseEvent DPad(2, True)
                 Case 27000
-                    LeftPressed = False
+                    LeftPressed = True
                     UpPressed = False
-                    RightPressed = True
+                    RightPressed = False
                     DownPressed = False
                     ClearedAll = False
                     RaiseEvent DPad(3, True)
@@ -793,17 +793,17 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
             ' exactly 32767 counts as centred. A reading of 32511 gives about -0.0078 and is
             ' reported as movement. This first branch fires when the value is non-zero and differs
             ' from the stored one.
-            If (((joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> 0) And ((joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> StickPositionX)) Then
+            If (((joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> 0) And (CSng((joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767) <> StickPositionX)) Then
                 StickPositionX = (joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767
                 RaiseEvent Analog_Sticks(0, StickPositionX)
-            ElseIf StickPositionX = (joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 = False And StickPositionX <> 0 Then
+            ElseIf StickPositionX = CSng((joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767) = False And StickPositionX <> 0 Then
                 StickPositionX = (joyStickInfo.dwXpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767
                 RaiseEvent Analog_Sticks(0, StickPositionX)
             End If
-            If (((joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> 0) And ((joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> StickPositionY)) Then
+            If (((joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 <> 0) And (CSng((joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767) <> StickPositionY)) Then
                 StickPositionY = (joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767
                 RaiseEvent Analog_Sticks(1, StickPositionY)
-            ElseIf StickPositionY = (joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767 = False And StickPositionY <> 0 Then
+            ElseIf StickPositionY = CSng((joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767) = False And StickPositionY <> 0 Then
                 StickPositionY = (joyStickInfo.dwYpos - JOY_BUTTON_MOVE_DEFAULT_ANALOG) / 32767
                 RaiseEvent Analog_Sticks(1, StickPositionY)
             End If
@@ -918,21 +918,21 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                 Case JOY_BUTTON4 + 6
                     ' NOTHING TO SHOW
                     Exit Sub
-                ' This case does not test or set a latch. Its events repeat on every poll while
-                ' the button is held.
                 Case JOY_BUTTON_LEFT_2
                     If joyStickInfo.dwButtonNumber = 1 Then
-                        RaiseEvent JoystickButtonPressed(GameButtons.BackButton1Pressed, -1)
-                        RaiseEvent ButtonDown(5)
-
+                        If BackButton1Pressed = False Then
+                            BackButton1Pressed = True
+                            RaiseEvent JoystickButtonPressed(GameButtons.BackButton1Pressed, -1)
+                            RaiseEvent ButtonDown(5)
+                        End If
                     End If
-                ' The flag is set here but not tested before raising, so these events also repeat
-                ' on every poll while the button is held.
                 Case JOY_BUTTON_RIGHT_2
                     If joyStickInfo.dwButtonNumber = 1 Then
-                        BackButton2Pressed = True
-                        RaiseEvent JoystickButtonPressed(GameButtons.BackButton2Pressed, -1)
-                        RaiseEvent ButtonDown(6)
+                        If BackButton2Pressed = False Then
+                            BackButton2Pressed = True
+                            RaiseEvent JoystickButtonPressed(GameButtons.BackButton2Pressed, -1)
+                            RaiseEvent ButtonDown(6)
+                        End If
                     End If
                 Case JOY_BUTTON_LEFT_1 ' 64
                     If joyStickInfo.dwButtonNumber = 1 Then
@@ -952,16 +952,16 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                     End If
                 Case &H100 ' 256
                     If joyStickInfo.dwButtonNumber = 1 Then
-                        If SelectPressed = False Then
-                            SelectPressed = True
+                        If StartPressed = False Then
+                            StartPressed = True
                             RaiseEvent JoystickButtonPressed(GameButtons.StartPressed, -1)
                             RaiseEvent ButtonDown(9)
                         End If
                     End If
                 Case &H200 ' 512
                     If joyStickInfo.dwButtonNumber = 1 Then
-                        If StartPressed = False Then
-                            StartPressed = True
+                        If SelectPressed = False Then
+                            SelectPressed = True
                             RaiseEvent JoystickButtonPressed(GameButtons.SelectPressed, -1)
                             RaiseEvent ButtonDown(10)
                         End If
@@ -1424,13 +1424,13 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
 
                 Case Keys.D4
 
-                ' This restarts track 0 and hides the playlist. Control is given back, but the
-                ' character's position is frozen.
+                ' This restarts track 0 and hides the playlist. Control is given back and the
+                ' character's position is released.
                 Case ListBUttonKey
                     MusicPlayer.PlayMusic(0, False)
                     MusicPlayer.ShowPlayList = False
                     Player.CanControlCharacter = True
-                    Player.Character.FreezePosition = True
+                    Player.Character.FreezePosition = False
                     Exit Select
                 Case Keys.Pause
 

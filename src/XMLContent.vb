@@ -92,6 +92,7 @@ Public Class XMLContent
                     sb.ToString(), len)
 
             End If
+            Return sb.ToString()
         End Function
 
         Public Function GetInteger( _
@@ -213,13 +214,13 @@ Public Class XMLContent
         If PIndex >= 0 Then
             sIndex = PIndex
         End If
-        ' An index past the end loads the first playlist.
+        ' An index past the end loads the first playlist; with none, the name is kept.
         If sIndex <= SWEE.Count - 1 Then
             PlayListName = SWEE(sIndex)
             If (PIndex = -1) Then
                 sIndex = sIndex + 1
             End If
-        Else
+        ElseIf SWEE.Count > 0 Then
             PlayListName = SWEE(0)
             If (PIndex = -1) Then
                 sIndex = 1
@@ -314,6 +315,7 @@ Public Class XMLContent
                 End If
             End If
         End While
+        reader.Close()
     End Sub
     Public Shared Sub Read()
         ' Loads songs from the current PlayListName into the Streamed lists. The layout is flat:
@@ -351,7 +353,7 @@ Public Class XMLContent
 
 
         If Not StreamedFlags Is Nothing Then
-            StreamedTitles.Clear()
+            StreamedFlags.Clear()
             StreamedFlags = Nothing
         End If
         StreamedFlags = New System.Collections.ObjectModel.Collection(Of String)
@@ -381,12 +383,11 @@ Public Class XMLContent
                     sName = reader.LocalName.ToUpper
                 End If
             ElseIf (reader.Depth = 2) And Not reader.Value.ToString = "" Then
-                ' Every tag name and value seen since the last SOUND or TITLE is remembered, and a
-                ' depth-2 value already in that set is dropped before dispatch. After a TITLE,
-                ' TIME 120 followed by LENGHT 120 stores only the time. A value equal to a tag
-                ' name seen since then is dropped too.
-                If Not manager.Contains(reader.Value.ToString) Then
-                    manager.Add(reader.Value.ToString)
+                ' Every tag name, and each value with its tag, seen since the last SOUND or TITLE
+                ' is remembered, and a tag's value already in that set is dropped before dispatch.
+                ' After a TITLE, TIME 120 followed by LENGHT 120 stores both.
+                If Not manager.Contains(sName & ":" & reader.Value.ToString) Then
+                    manager.Add(sName & ":" & reader.Value.ToString)
                     ' A song path is built across three tags that must come in this order.
                     ' ROOTBANK resets the buffer, RPF appends to it, and SOUND appends and
                     ' commits. ROOTBANK a, RPF b, SOUND c gives A_B_C. Without the ROOTBANK it
@@ -446,6 +447,7 @@ Public Class XMLContent
                 End If
             End If
         End While
+        reader.Close()
     End Sub
 
     ''' <summary>
@@ -497,7 +499,7 @@ Public Class XMLContent
                             ' A stored value that is not numeric leaves NextInt32 or NextSingle
                             ' unchanged rather than resetting it.
                             If IsNumeric(ContentValues(ContentNames.IndexOf(CName))) Then
-                                NextInt32 = Convert.ToInt32(ContentValues(ContentNames.IndexOf(CName)))
+                                NextInt32 = CInt(ContentValues(ContentNames.IndexOf(CName)))
                             End If
                         Case CTypes.CSingle
                             If IsNumeric(ContentValues(ContentNames.IndexOf(CName))) Then
@@ -572,6 +574,7 @@ Public Class XMLContent
                 End If
             End If
         End While
+        reader.Close()
     End Sub
     ''' <summary>
     ''' Loads the skin paired with the current playlist into the HUD and ANIM fields. Both content
@@ -627,11 +630,9 @@ Public Class XMLContent
                         ANIM_TXD = reader.Value.ToString
                     ElseIf sName = "ANIM_INSTANCES" Then
                         If IsNumeric(reader.Value) Then
-                            ' Fields read with Convert.ToInt32 need a whole number. IsNumeric also
-                            ' passes 12.5, which Convert.ToInt32 rejects with a FormatException,
-                            ' whereas the fields converted with CInt further down round such a
-                            ' value.
-                            ANIM_INSTANCES = Convert.ToInt32(reader.Value.ToString)
+                            ' IsNumeric also passes 12.5, which CInt rounds to a whole number,
+                            ' with ties going to even.
+                            ANIM_INSTANCES = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_ROTATION_SPEED" Then
                         If IsNumeric(reader.Value) Then
@@ -646,7 +647,7 @@ Public Class XMLContent
                         ' turns it off. Text must be exactly True or False, and anything else
                         ' leaves the flag as it was.
                         If IsNumeric(reader.Value) Then
-                            If Convert.ToInt32(reader.Value.ToString) = 1 Then
+                            If CInt(reader.Value.ToString) = 1 Then
                                 HUD_ENABLE_CAM = True
                             Else
                                 HUD_ENABLE_CAM = False
@@ -668,7 +669,7 @@ Public Class XMLContent
                         ANIM_TEX2 = reader.Value.ToString
                     ElseIf sName = "GUI_TIME_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_TIMER_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_TIMER_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_HINT_DIRECTION" Then
                         Dim hintres As Boolean = False
@@ -683,13 +684,13 @@ Public Class XMLContent
                         HUD_SMALL_COLOR = Color.FromName(reader.Value.ToString)
                     ElseIf sName = "GUI_SMALL_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_TEXT_OUTLINE_COLOR" Then
                         'not supported yet
                     ElseIf sName = "GUI_TITLE_FONT" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_TITLE_FONT = Convert.ToInt32(reader.Value.ToString)
+                            HUD_TITLE_FONT = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_TITLE_TEXT" Then
                         Dim str As String = reader.Value.ToString
@@ -709,33 +710,33 @@ Public Class XMLContent
                         End If
                     ElseIf sName = "GUI_TITLE_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_TITLE_POS_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_TITLE_POS_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_TITLE_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_TITLE_POS_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_TITLE_POS_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_TITLE_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_TITLE_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_TITLE_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_TITLE_COLOR" Then
                         HUD_TITLE_COLOR = Color.FromName(reader.Value.ToString)
                     ElseIf sName = "GUI_SMALL_WIDTH" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_WIDTH = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_WIDTH = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_HEIGHT" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_HEIGHT = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_HEIGHT = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON" Then
                         HUD_SMALL_BUTTON = reader.Value.ToString
@@ -771,7 +772,7 @@ Public Class XMLContent
                         HUD_PLAYLIST_TEXT_COLOR = Color.FromName(reader.Value.ToString)
                     ElseIf sName = "GUI_PLAYLIST_SELECT_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_PLAYLIST_SELECT_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_PLAYLIST_SELECT_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_PLAYLIST_TEXT_WIDTH" Then
                         If IsNumeric(reader.Value) Then
@@ -813,25 +814,25 @@ Public Class XMLContent
                         HUD_PLAYLIST_TEXT_BACKGROUND_COLOR = Color.FromName(reader.Value.ToString)
                     ElseIf sName = "GUI_PLAYLIST_TEXT_BACKGROUND_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_PLAYLIST_TEXT_BACKGROUND_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_PLAYLIST_TEXT_BACKGROUND_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_PLAYLIST_COLOR_OVERLAY_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_PLAYLIST_COLOR_OVERLAY_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_PLAYLIST_COLOR_OVERLAY_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_PLAYLIST_COUNT" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_PLAYLIST_COUNT = Convert.ToInt32(reader.Value.ToString)
+                            HUD_PLAYLIST_COUNT = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON_TXD" Then
                         HUD_SMALL_BUTTON_TXD = reader.Value.ToString
                     ElseIf sName = "GUI_SMALL_BUTTON_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_BUTTON_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_BUTTON_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_BUTTON_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_BUTTON_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON_WIDTH" Then
                         If IsNumeric(reader.Value) Then
@@ -843,7 +844,7 @@ Public Class XMLContent
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON_TRANSPARENCY" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_BUTTON_TRANSPARENCY = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_BUTTON_TRANSPARENCY = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_BUTTON_HOVER_COLOR" Then
                         ' Unlike the other colours, this tag takes a KnownColor enumeration number
@@ -860,31 +861,31 @@ Public Class XMLContent
                         HUD_SMALL_INFO_STRING = str
                     ElseIf sName = "GUI_SMALL_INFO_TITLE_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_TITLE_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_TITLE_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_INFO_TITLE_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_TITLE_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_TITLE_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_INFO_TEXT_SIZE" Then
                         'not used
                     ElseIf sName = "GUI_SMALL_ARTIST_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_ARTIST_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_ARTIST_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_ARTIST_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_ARTIST_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_ARTIST_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_ARTIST_SIZE" Then
                         'not used
                     ElseIf sName = "GUI_SMALL_SONG_X" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_SONG_X = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_SONG_X = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_SONG_Y" Then
                         If IsNumeric(reader.Value) Then
-                            HUD_SMALL_INFO_SONG_Y = Convert.ToInt32(reader.Value.ToString)
+                            HUD_SMALL_INFO_SONG_Y = CInt(reader.Value.ToString)
                         End If
                     ElseIf sName = "GUI_SMALL_SONG_SIZE" Then
                         'not used
@@ -911,5 +912,6 @@ Public Class XMLContent
                 End If
             End If
         End While
+        reader.Close()
     End Sub
 End Class

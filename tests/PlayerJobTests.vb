@@ -64,7 +64,7 @@ Public Class PlayerJobTests
 
     <Fact>
     Public Sub PlayButtonAsksForTheSelectedSongFromItsStart()
-        Dim o As Output = Run(RadioOn & "; key O; wheel -127; wheel -127; " & ConfirmOne & "; joy 512")
+        Dim o As Output = Run(RadioOn & "; key O; wheel -127; wheel -127; " & ConfirmOne & "; joy 256")
         Assert.Equal(Song("PARROT_ROCK_NIGHT_DRIVE", 2500), FirstSong(o(8)))
     End Sub
 
@@ -99,7 +99,7 @@ Public Class PlayerJobTests
     Public Sub HideKeyHidesThePlaylistAndTheHud()
         Dim o As Output = Run(RadioOn & "; key O; tick; key M; tick")
         Assert.Equal({"Player.CanControlCharacter = True", "DISPLAY_HUD(False)", "DISPLAY_RADAR(False)"}, o(6).SkipWhile(Function(l) Not l.StartsWith("Player.")).Take(3))
-        Assert.Equal({"Player.CanControlCharacter = True", "Ped.FreezePosition = True"}, o(6).Skip(o(6).Length - 2))
+        Assert.Equal({"Player.CanControlCharacter = True", "Ped.FreezePosition = False"}, o(6).Skip(o(6).Length - 2))
         Assert.DoesNotContain(RectName & "(0.5, 0.5, 1, 1, 0, 0, 0, 160)", o(7))
     End Sub
 
@@ -204,7 +204,7 @@ Public Class PlayerJobTests
 
     <Fact>
     Public Sub PlayingTheLastSongPreparesTheFirst()
-        Dim o As Output = Run(RadioOn & "; key O; wheel 127; " & ConfirmOne & "; joy 512")
+        Dim o As Output = Run(RadioOn & "; key O; wheel 127; " & ConfirmOne & "; joy 256")
         Assert.Equal({Song("PARROT_ROCK_LAST_CALL", 4000), Song("PARROT_ROCK_OPENING", 1500)}, o(7).Where(Function(l) l.StartsWith(PlaySongName)).Distinct())
     End Sub
 

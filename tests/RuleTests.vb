@@ -39,7 +39,16 @@ Public Class RuleTests
         Assert.Equal({"A_B_C", "D_E", "G"}, XMLContent.StreamedFiles)
         Assert.Equal({"~r~One", "[*r Two", "Three"}, XMLContent.StreamedTitles)
         Assert.Equal({120, 8}, XMLContent.StreamedTimes)
-        Assert.Equal({9}, XMLContent.StreamedLenghts)
+        Assert.Equal({9, 120}, XMLContent.StreamedLenghts)
+    End Sub
+
+    <Fact>
+    Public Sub PlayMusicCountsASongAsPlayingOnlyWhenItStarted()
+        InProcess.Folder("scripts/radio/u.xml", "<p><rootbank>a</rootbank><rpf>b</rpf><sound>c</sound><time>0</time></p>")
+        XMLContent.PrepareNextPlaylist(0)
+        MusicPlayer.Start(False)
+        Assert.Equal(0, MusicPlayer.PlayMusic())
+        Assert.False(MusicPlayer.isPlaying)
     End Sub
 
     <Fact>
@@ -52,7 +61,7 @@ Public Class RuleTests
                    End Sub
         Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "scripts", "radio"))
         Skin("<GUI_ENABLE_CAM>1</GUI_ENABLE_CAM><GUI_HINT_DIRECTION>false</GUI_HINT_DIRECTION><GUI_SELECT_OFFSET>40</GUI_SELECT_OFFSET><GUI_TITLE_TEXT>[*y*]Radio</GUI_TITLE_TEXT>" &
-             "<GUI_PLAYLIST_TEXT_COLOR>Red</GUI_PLAYLIST_TEXT_COLOR><GUI_TITLE_COLOR>NoSuchColour</GUI_TITLE_COLOR><GUI_SMALL_BUTTON_HOVER_COLOR>141</GUI_SMALL_BUTTON_HOVER_COLOR><GUI_PLAYLIST_COUNT>3</GUI_PLAYLIST_COUNT>")
+             "<GUI_PLAYLIST_TEXT_COLOR>Red</GUI_PLAYLIST_TEXT_COLOR><GUI_TITLE_COLOR>NoSuchColour</GUI_TITLE_COLOR><GUI_SMALL_BUTTON_HOVER_COLOR>141</GUI_SMALL_BUTTON_HOVER_COLOR><GUI_PLAYLIST_COUNT>3.4</GUI_PLAYLIST_COUNT>")
         Assert.True(MusicPlayer.HUD_ENABLE_CAM)
         Assert.False(MusicPlayer.HUD_HINT_DIRECTION)
         Assert.Equal(40, MusicPlayer.HUD_SELECT_OFFSET)
@@ -83,5 +92,8 @@ Public Class RuleTests
             Steps.Add(XMLContent.PlayListName)
         Next
         Assert.Equal({Lists(1), Lists(0), Lists(1), Lists(0)}, Steps)
+        InProcess.Folder("scripts/radio/notes.txt", "")
+        XMLContent.PrepareNextPlaylist()
+        Assert.Equal(Lists(0), XMLContent.PlayListName)
     End Sub
 End Class

@@ -1,5 +1,6 @@
-/* Stand-in for winmm's joyGetPosEx, which GtaJoypad declares and Mono lacks: it reports the joypad
-   state that the host sets with joySetState (centred, no button, by default). */
+/* Stand-in for winmm's joyGetPosEx, which GtaJoypad declares and Mono lacks: one joypad, number 0,
+   reports the state that the host sets with joySetState (centred, no button, by default); any other
+   number answers JOYERR_UNPLUGGED and leaves the structure as it was. */
 #include <string.h>
 
 typedef struct {
@@ -24,6 +25,8 @@ void joySetState(int buttons, int pov, int x, int y, int z, int r)
 int joyGetPosEx(unsigned id, JOYINFOEX *info)
 {
     int size = info->dwSize, flags = info->dwFlags;
+    if (id != 0)
+        return 167;
     memcpy(info, &state, sizeof state);
     info->dwSize = size;
     info->dwFlags = flags;
