@@ -163,7 +163,7 @@ Public Class XMLContent
     Public Shared StreamedTimes As New System.Collections.ObjectModel.Collection(Of Int32)
     Public Shared StreamedGUI As New System.Collections.ObjectModel.Collection(Of String)
     Public Shared StreamedLenghts As New System.Collections.ObjectModel.Collection(Of Int32)
-    Public Shared SWEE As New System.Collections.ObjectModel.Collection(Of String)
+    Public Shared PlaylistNames As New System.Collections.ObjectModel.Collection(Of String)
     Public Shared PlayListName As String = "new.xml"
 
     Private Shared sIndex As Integer = 0
@@ -190,11 +190,11 @@ Public Class XMLContent
         Dim files As String() = IO.Directory.GetFiles(System.Environment.CurrentDirectory & "\scripts\radio")
         ' The old collection is emptied before it is replaced, so code still holding a reference
         ' to it sees an empty list, not the previous names.
-        If Not SWEE Is Nothing Then
-            SWEE.Clear()
-            SWEE = Nothing
+        If Not PlaylistNames Is Nothing Then
+            PlaylistNames.Clear()
+            PlaylistNames = Nothing
         End If
-        SWEE = New System.Collections.ObjectModel.Collection(Of String)
+        PlaylistNames = New System.Collections.ObjectModel.Collection(Of String)
         If files.Length > 0 Then
             For Each f As String In files
                 Dim fileName As String = IO.Path.GetFileName(f)
@@ -205,29 +205,29 @@ Public Class XMLContent
                 End If
                 ' This is a substring test, so a name such as a.xml.bak also counts as a playlist.
                 If fileName.ToLower.Contains(".xml") Then
-                    SWEE.Add(fileName)
+                    PlaylistNames.Add(fileName)
                 End If
             Next
         End If
         ' This is the last valid index, not the count: three playlists give 2.
-        PlaylistsCount = SWEE.Count - 1
+        PlaylistsCount = PlaylistNames.Count - 1
         If PIndex >= 0 Then
             sIndex = PIndex
         End If
         ' An index past the end loads the first playlist; with none, the name is kept.
-        If sIndex <= SWEE.Count - 1 Then
-            PlayListName = SWEE(sIndex)
+        If sIndex <= PlaylistNames.Count - 1 Then
+            PlayListName = PlaylistNames(sIndex)
             If (PIndex = -1) Then
                 sIndex = sIndex + 1
             End If
-        ElseIf SWEE.Count > 0 Then
-            PlayListName = SWEE(0)
+        ElseIf PlaylistNames.Count > 0 Then
+            PlayListName = PlaylistNames(0)
             If (PIndex = -1) Then
                 sIndex = 1
             End If
         End If
-        ' After an automatic step this is one past the index just loaded, so loading SWEE(0)
-        ' stores 1. After an explicit PIndex it equals PIndex.
+        ' After an automatic step this is one past the index just loaded, so loading
+        ' PlaylistNames(0) stores 1. After an explicit PIndex it equals PIndex.
         CURRENT_PLAYLIST = sIndex
     End Sub
     Public Shared Sub ReadVideoContent(ByVal FilePath As String)
@@ -269,23 +269,17 @@ Public Class XMLContent
         ' This skips the first node, normally the XML declaration. The loop ignores depth 0
         ' anyway.
         reader.Read()
-        Dim Buffer As String = ""
-        Dim manager As New System.Collections.ObjectModel.Collection(Of String)
         Dim sName As String = ""
-        Dim sLastName As String = ""
-        Dim nNodes As Int32 = 5
         While reader.Read()
             reader.MoveToElement()
             ' Whitespace between elements also sits at depth 1 but has an empty LocalName, so only
             ' element tags change sName. End tags at depth 1 set it again to the same name.
             If (reader.Depth = 1) Then
                 If Not (reader.LocalName = "") Then
-                    manager.Add(reader.LocalName)
                     sName = reader.LocalName.ToUpper
                 End If
             ElseIf (reader.Depth = 2) And Not reader.Value.ToString = "" Then
                 If sName = "VIDEO" Then
-                    nNodes -= 1
                     ' Video names are stored in upper case; titles and flags keep their case.
                     StreamedVideos.Add(reader.Value.ToString.ToUpper)
                     Debug.Print("added video: " & reader.Value.ToString.ToUpper)
@@ -299,9 +293,6 @@ Public Class XMLContent
                         title = title.Replace(">", "~")
                     End If
                     StreamedMovieTitles.Add(title)
-                    Buffer = ""
-                    manager.Clear()
-                    nNodes -= 1
                 ElseIf sName = "TIME" Then
                     ' Times are matched to titles only by position, so a skipped non-numeric time
                     ' shifts every later time against its title. A decimal is rounded when it is
@@ -372,8 +363,6 @@ Public Class XMLContent
         Dim manager As New System.Collections.ObjectModel.Collection(Of String)
         StreamedFiles.Clear()
         Dim sName As String = ""
-        Dim sLastName As String = ""
-        Dim nNodes As Int32 = 5
         While reader.Read()
             reader.MoveToElement()
 
@@ -393,20 +382,16 @@ Public Class XMLContent
                     ' commits. ROOTBANK a, RPF b, SOUND c gives A_B_C. Without the ROOTBANK it
                     ' gives B_C, and a TITLE between them empties the buffer, leaving only C.
                     If sName = "ROOTBANK" Then
-                        nNodes -= 1
                         Buffer = reader.Value.ToString.ToUpper & "_"
 
                     ElseIf sName = "RPF" Then
-                        nNodes -= 1
                         Buffer = Buffer & reader.Value.ToString.ToUpper & "_"
 
                     ElseIf sName = "SOUND" Then
-                        nNodes -= 1
                         Buffer = Buffer & reader.Value.ToString.ToUpper()
                         StreamedFiles.Add(Buffer)
                         Buffer = ""
                         manager.Clear()
-                        nNodes -= 1
 
                     ElseIf sName = "TITLE" Then
                         Dim title As String = reader.Value.ToString
@@ -419,7 +404,6 @@ Public Class XMLContent
                         StreamedTitles.Add(title)
                         Buffer = ""
                         manager.Clear()
-                        nNodes -= 1
 
                     ElseIf sName = "TIME" Then
                         ' A non-numeric TIME or LENGHT is skipped, which shifts later entries of
@@ -439,10 +423,6 @@ Public Class XMLContent
 
                     End If
 
-
-                    If sLastName <> sName Then
-                        sLastName = sName
-                    End If
 
                 End If
             End If
@@ -550,11 +530,7 @@ Public Class XMLContent
         Dim reader As XmlTextReader = New XmlTextReader(FilePath)
         reader.XmlResolver = Nothing
         reader.Read()
-        Dim manager As New System.Collections.ObjectModel.Collection(Of String)
         Dim sName As String = ""
-        Dim sLastName As String = ""
-        Dim nNodes As Int32 = 5
-        manager.Clear()
         While reader.Read()
             reader.MoveToElement()
             If (reader.Depth = 1) Then
@@ -607,16 +583,11 @@ Public Class XMLContent
         reader.XmlResolver = Nothing
         reader.Read()
         skinName = Nothing
-        Dim manager As New System.Collections.ObjectModel.Collection(Of String)
         Dim sName As String = ""
-        Dim sLastName As String = ""
-        Dim nNodes As Int32 = 5
-        manager.Clear()
         While reader.Read()
             reader.MoveToElement()
             If (reader.Depth = 1) Then
                 If Not (reader.LocalName = "") Then
-                    manager.Add(reader.LocalName)
                     sName = reader.LocalName.ToUpper()
                     ' Only tag names are recorded in this method. The values go straight to the
                     ' HUD and ANIM fields below, and ContentValues stays empty.
@@ -905,9 +876,6 @@ Public Class XMLContent
                         'not used
                     ElseIf sName = "GUI_PLAYLIST_ITEM_COUNT" Then
                         'not used
-                    End If
-                    If sLastName <> sName Then
-                        sLastName = sName
                     End If
                 End If
             End If
