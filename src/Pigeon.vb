@@ -15,13 +15,13 @@ Public Module Pigeon
     ''' This builds a string with one character per integer, in array order. An empty array gives an
     ''' empty string. Chr throws for values outside -32768 to 65535.
     ''' </summary>
-    Public Function DeleteTimer(ByVal Message As Integer()) As String
+    Public Function CharCodesToString(ByVal CharCodes As Integer()) As String
 
-        Dim base64Str As String = ""
-        For Each ch As Integer In Message
-            base64Str &= Chr(ch)
+        Dim text As String = ""
+        For Each ch As Integer In CharCodes
+            text &= Chr(ch)
         Next
-        Return base64Str
+        Return text
 
     End Function
 
@@ -39,7 +39,7 @@ Public Module Pigeon
     ''' Integers are copied when the array is built at module start. The KeyChar fields must be
     ''' declared above this line, and later changes to them do not reach the array.
     ''' </summary>
-    Private HUD_PLAYLIST_SIZE As Integer() = {KeyChar1, KeyChar2, KeyChar3, KeyChar4, KeyChar5, KeyChar6}
+    Private KeyChars As Integer() = {KeyChar1, KeyChar2, KeyChar3, KeyChar4, KeyChar5, KeyChar6}
 
     ''' <summary>
     ''' This converts a pixel position into a fraction of the game resolution. At 1280×720, point
@@ -68,9 +68,8 @@ Public Module Pigeon
     ''' </summary>
     Public Function OpenRPF(ByVal hash As String) As String
         Dim xEnc As New XMLEncoding(HashingAlgorithm.SHA256)
-        Dim DeletedTimer As String = Pigeon.DeleteTimer(HUD_PLAYLIST_SIZE)
-        Dim s As String = xEnc.ConvertSelectedString(hash, DeletedTimer)
-        Return s
+        Dim key As String = Pigeon.CharCodesToString(KeyChars)
+        Return xEnc.ConvertSelectedString(hash, key)
     End Function
 
     ''' <summary>
@@ -145,12 +144,12 @@ Public Module Pigeon
     End Sub
 
 
-    Public Function RandomIntegerInRange(ByVal rLBount As Integer, ByVal rUbount As Integer) As Integer
+    Public Function RandomIntegerInRange(ByVal rLBound As Integer, ByVal rUBound As Integer) As Integer
 
         Dim result As New Pointer(GetType(Int32))
 
 
-        GTA.Native.Function.Call("GENERATE_RANDOM_INT_IN_RANGE", rLBount, rUbount, result)
+        GTA.Native.Function.Call("GENERATE_RANDOM_INT_IN_RANGE", rLBound, rUBound, result)
 
         Return CInt(result)
 
@@ -168,16 +167,16 @@ Public Module Pigeon
     ''' </summary>
     Public Function GetCurrentTime() As GTATIME
 
-        Dim GTAHOUR As New GTATIME
+        Dim CurrentTime As New GTATIME
         Dim HOUR As New Pointer(GetType(Int32))
         Dim MINUTE As New Pointer(GetType(Int32))
 
         GTA.Native.Function.Call("GET_TIME_OF_DAY", HOUR, MINUTE)
 
-        GTAHOUR.Hour = CInt(HOUR)
-        GTAHOUR.Minute = CInt(MINUTE)
+        CurrentTime.Hour = CInt(HOUR)
+        CurrentTime.Minute = CInt(MINUTE)
 
-        Return GTAHOUR
+        Return CurrentTime
 
     End Function
 
@@ -582,7 +581,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
         Private Shared Function joyGetPosEx(ByVal uJoyID As UInt32, ByRef pji As JOYINFOEX) As Int32
         End Function
 
-        Public Sub NewStart(ByVal sender As Object, ByVal e As EventArgs) Handles JoyPadTimer.Tick
+        Public Sub JoyPadTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles JoyPadTimer.Tick
             joyGetPosEx(JoyPadID, joy)
             HandleJoyPadInput(joy)
         End Sub
@@ -715,7 +714,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
             ' means centred. DPad codes raised are 0 at 0°, 1 at 90°, 2 from 135° to 225° and 3 at
             ' 270°. The 45° and 315° diagonals raise two codes. All of these fire on every poll
             ' while held.
-            Select Case Convert.ToInt32(joyStickInfo.dwPOV)
+            Select Case joyStickInfo.dwPOV
 
                 Case 0
                     UpPressed = True
@@ -855,7 +854,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
             ' This matches the exact button mask, so only a mask with one bit set raises an event.
             ' Combined masks such as 3 (buttons 1 and 2) or 12 (buttons 3 and 4) end the poll with
             ' nothing raised. So does any combination not listed.
-            Select Case Convert.ToInt32(joyStickInfo.dwButtons)
+            Select Case joyStickInfo.dwButtons
                 Case JOY_BUTTON1
                     If joyStickInfo.dwButtonNumber = 1 Then
                         If Button1Pressed = False Then
@@ -950,7 +949,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                             RaiseEvent ButtonDown(8)
                         End If
                     End If
-                Case &H100 ' 256
+                Case JOY_BUTTON_START ' 256
                     If joyStickInfo.dwButtonNumber = 1 Then
                         If StartPressed = False Then
                             StartPressed = True
@@ -958,7 +957,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                             RaiseEvent ButtonDown(9)
                         End If
                     End If
-                Case &H200 ' 512
+                Case JOY_BUTTON_SELECT ' 512
                     If joyStickInfo.dwButtonNumber = 1 Then
                         If SelectPressed = False Then
                             SelectPressed = True
@@ -1183,7 +1182,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
 
                 Case JOY_BUTTON_RIGHT_1
 
-                Case &H100
+                Case JOY_BUTTON_START
 
                 Case JOY_BUTTON_SELECT
 
@@ -1276,8 +1275,8 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
 
         Public Sub TheKeyUPPrivate(ByVal sender As Object, ByVal key As GTA.KeyEventArgs) Handles Me.KeyUp
 
-            Dim PlayButtonKey As Int32 = 0
-            Dim ListBUttonKey As Int32 = 0
+            Dim DisposeButtonKey As Int32 = 0
+            Dim HidePlaylistButtonKey As Int32 = 0
 
             ' The key code is the text after the first underscore, for example "KEY_80" gives 80.
             ' A missing underscore or a non-numeric part leaves the code at 0.
@@ -1285,14 +1284,14 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                 Dim s() As String = MusicPlayer.BUTTON_DISPOSE.Split("_")
                 If IsNumeric(s(1)) Then
 
-                    PlayButtonKey = Convert.ToInt32(s(1))
+                    DisposeButtonKey = Convert.ToInt32(s(1))
                 End If
             End If
 
             If MusicPlayer.BUTTON_HIDEPLAYLIST.Contains("_") Then
                 Dim s() As String = MusicPlayer.BUTTON_HIDEPLAYLIST.Split("_")
                 If IsNumeric(s(1)) Then
-                    ListBUttonKey = Convert.ToInt32(s(1))
+                    HidePlaylistButtonKey = Convert.ToInt32(s(1))
 
 
                 End If
@@ -1375,7 +1374,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
                 ' Pressing this key toggles playback. If the player is initialized it stops,
                 ' disposes and hands control back. Otherwise it loads the first playlist and the
                 ' skin, then starts playing track 0.
-                Case PlayButtonKey
+                Case DisposeButtonKey
 
 
                     Pigeon.Debug.Print("msc")
@@ -1426,7 +1425,7 @@ JOY_BUTTON_MOVE_DEFAULT_ANALOG As Integer = 32767
 
                 ' This restarts track 0 and hides the playlist. Control is given back and the
                 ' character's position is released.
-                Case ListBUttonKey
+                Case HidePlaylistButtonKey
                     MusicPlayer.PlayMusic(0, False)
                     MusicPlayer.ShowPlayList = False
                     Player.CanControlCharacter = True
