@@ -118,7 +118,7 @@ Class MusicPlayer
 
 
     End Sub
-    Private Shared Sub OpenDialog(ByVal e_s As String)
+    Private Shared Sub OpenDialog(ByVal StreamName As String)
         Native.Function.Call("REGISTER_SCRIPT_WITH_AUDIO", 1)
         Native.Function.Call(OpenRPF("ccf14f67705e66c084e453af8d2f4db36ae81f8fa17f0ab3b1e653a11fd4c1256bf7d12228a1521fdc2eaf7d3b1eec4c"), Game.LocalPlayer.Character)
 
@@ -128,13 +128,13 @@ Class MusicPlayer
     ''' An empty name returns -1 without any audio call. The script registers with audio before each
     ''' start, and PlayTime is refreshed after the start.
     ''' </summary>
-    Private Shared Function PlaySong(ByVal e_s As String, Optional ByVal StartFrom As Integer = 0) As Integer
-        If e_s = "" Then Return -1
+    Private Shared Function PlaySong(ByVal StreamName As String, Optional ByVal StartFrom As Integer = 0) As Integer
+        If StreamName = "" Then Return -1
         Dim iInt As Integer = 0
 
         Native.Function.Call("REGISTER_SCRIPT_WITH_AUDIO", 1)
-        iInt = Native.Function.Call(Of Integer)(OpenRPF(("d801d6b8c85aaed9d75f6a3595bf025b48ffa67bbdd7ca34e5467b6740625d7e3974024403f5eafb1a8bbea89343b30ab7172dfc9dde9d486717b4e228528593c1006041b438eae1d0b67756328d69ec")), e_s, StartFrom)
-        PlayTime = Native.Function.Call(Of Integer)(OpenRPF(("29e21fc257ee961f7983fc56f27eebf5983e61b70cb07efc84e90f2c41478e2a7352bd6fa175236cc47f71c8d3c3ba67")))
+        iInt = Native.Function.Call(Of Integer)(OpenRPF("d801d6b8c85aaed9d75f6a3595bf025b48ffa67bbdd7ca34e5467b6740625d7e3974024403f5eafb1a8bbea89343b30ab7172dfc9dde9d486717b4e228528593c1006041b438eae1d0b67756328d69ec"), StreamName, StartFrom)
+        PlayTime = Native.Function.Call(Of Integer)(OpenRPF("29e21fc257ee961f7983fc56f27eebf5983e61b70cb07efc84e90f2c41478e2a7352bd6fa175236cc47f71c8d3c3ba67"))
         Return iInt
     End Function
     ''' <summary>
@@ -281,26 +281,26 @@ Class MusicPlayer
             Native.Function.Call("REMOVE_TXD", L_A_TXD)
             L_A_TXD = 0
         End If
-        If TXD_ltdtxd > 0 Then
-            If Not IntTex5 = 0 Then
-                Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), IntTex5)
-                IntTex5 = 0
+        If BACKGROUND_TXD > 0 Then
+            If Not BACKGROUND_TEX = 0 Then
+                Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), BACKGROUND_TEX)
+                BACKGROUND_TEX = 0
             End If
-            Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), TXD_ltdtxd)
-            TXD_ltdtxd = 0
+            Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), BACKGROUND_TXD)
+            BACKGROUND_TXD = 0
         Else
-            TXD_ltdtxd = 0
+            BACKGROUND_TXD = 0
         End If
 
-        If LdTxd > 0 Then
-            If Not IntTex2 = -1 Then
-                Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), IntTex2)
+        If SMALL_BUTTON_TXD > 0 Then
+            If Not SMALL_BUTTON_TEX = -1 Then
+                Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), SMALL_BUTTON_TEX)
             End If
-            Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), LdTxd)
-            LdTxd = 0
-            IntTex2 = 0
+            Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), SMALL_BUTTON_TXD)
+            SMALL_BUTTON_TXD = 0
+            SMALL_BUTTON_TEX = 0
         Else
-            TXD_ltdtxd = 0
+            BACKGROUND_TXD = 0
         End If
         If IS_SAFE_FOR_DISPOSE = False Then
             Return False
@@ -362,7 +362,6 @@ Class MusicPlayer
     ''' </summary>
     Public Shared Sub ReloadPlaylist()
         Dim i As Integer
-        Dim intT As New GTA.Native.Pointer(GetType(Integer))
 
 
         XMLContent.Read()
@@ -424,15 +423,15 @@ Class MusicPlayer
             ' A missing length or flag for a single song falls back to 0 or -1.
             If XMLContent.StreamedTitles.Count = XMLContent.StreamedFiles.Count Then
                 If XMLContent.StreamedTimes.Count = XMLContent.StreamedTitles.Count Then
-                    Dim itt As Integer = 0
+                    Dim songLength As Integer = 0
                     If (XMLContent.StreamedLenghts.Count - 1) >= i Then
-                        itt = XMLContent.StreamedLenghts.Item(i)
+                        songLength = XMLContent.StreamedLenghts.Item(i)
                     End If
                     If (XMLContent.StreamedFlags.Count - 1) >= i Then
-                        AddSongToPlaylist(SongName, XMLContent.StreamedTitles.Item(i), XMLContent.StreamedTimes.Item(i), XMLContent.StreamedFlags.Item(i), itt)
+                        AddSongToPlaylist(SongName, XMLContent.StreamedTitles.Item(i), XMLContent.StreamedTimes.Item(i), XMLContent.StreamedFlags.Item(i), songLength)
                     Else
                         ' The Integer -1 becomes the string "-1" in the Flags parameter.
-                        AddSongToPlaylist(SongName, XMLContent.StreamedTitles.Item(i), XMLContent.StreamedTimes.Item(i), -1, itt)
+                        AddSongToPlaylist(SongName, XMLContent.StreamedTitles.Item(i), XMLContent.StreamedTimes.Item(i), -1, songLength)
                     End If
 
                 Else
@@ -482,8 +481,6 @@ Class MusicPlayer
         If PLAYLIST_HANDLES.Contains(cSongIndex) = False Then
             PLAYLIST_HANDLES.Clear()
             Dim iFrom As Integer = RangeFrom
-            Dim nY As Integer = HUD_PLAYLIST_TEXT_Y
-            Dim nCount As Integer = 0
             For Each si As Global_Values.DrawString In DrawString
                 If iFrom <= G_TITLES.Length - 1 Then
                     si.Text = G_TITLES(iFrom)
@@ -499,7 +496,6 @@ Class MusicPlayer
                 si.EdgeColor = Color.FromArgb(HUD_PLAYLIST_TEXT_BACKGROUND_TRANSPARENCY, HUD_PLAYLIST_TEXT_BACKGROUND_COLOR)
                 PLAYLIST_HANDLES.Add(iFrom)
                 iFrom += 1
-                nCount += 1
             Next
         End If
         TitleDrawString.TextScaleWidth = HUD_TITLE_WIDTH
@@ -687,7 +683,7 @@ Class MusicPlayer
         Return New Texture(bytes)
     End Function
 
-    Private Sub DopeWars_PerFrameDrawing(ByVal sender As System.Object, ByVal e As GTA.GraphicsEventArgs) Handles MyBase.PerFrameDrawing
+    Private Sub MusicPlayer_PerFrameDrawing(ByVal sender As System.Object, ByVal e As GTA.GraphicsEventArgs) Handles MyBase.PerFrameDrawing
 
     End Sub
     ''' <summary>
@@ -732,39 +728,39 @@ Class MusicPlayer
             ShowPlayList = False
         End If
     End Sub
-    Private Shared LdTxd, TXD_ltdtxd, IntTex, IntTex2, IntTex3, IntTex4, IntTex5, IntTex6, IntTex7 As Integer
+    Private Shared SMALL_BUTTON_TXD, BACKGROUND_TXD, SMALL_BUTTON_TEX, BACKGROUND_TEX As Integer
     Private Shared SND_HANDLE As Integer
     ''' <summary>
-    ''' Finished sounds are released before a new ID is taken, so SOUNDHEADERS does not keep IDs of
+    ''' Finished sounds are released before a new ID is taken, so SOUND_IDS does not keep IDs of
     ''' sounds that have ended.
     ''' </summary>
     Private Shared Sub TriggerSound(ByVal SoundBankPath As String, ByVal SoundName As String)
         CleanupSounds()
         SND_HANDLE = Native.Function.Call(Of Integer)("GET_SOUND_ID")
         Native.Function.Call("PLAY_SOUND_FRONTEND", SND_HANDLE, SoundName)
-        SOUNDHEADERS.Add(SND_HANDLE)
+        SOUND_IDS.Add(SND_HANDLE)
 
     End Sub
     ''' <summary>
-    ''' Releases every finished sound ID and drops it from SOUNDHEADERS. Positions are removed from
+    ''' Releases every finished sound ID and drops it from SOUND_IDS. Positions are removed from
     ''' the highest down, so each removal leaves the lower ones in place. With finished sounds at 1
     ''' and 3, 3 is removed before 1.
     ''' </summary>
     Public Shared Sub CleanupSounds()
         Dim i As Integer = 0
         Dim pTDel As New ObjectModel.Collection(Of Integer)
-        For Each s As Integer In SOUNDHEADERS
+        For Each s As Integer In SOUND_IDS
             If (Native.Function.Call(Of Boolean)("HAS_SOUND_FINISHED", s)) Then
                 Native.Function.Call("RELEASE_SOUND_ID", s)
                 pTDel.Add(i)
             End If
             i += 1
         Next
-        If (pTDel.Count = SOUNDHEADERS.Count) Then
-            SOUNDHEADERS.Clear()
+        If (pTDel.Count = SOUND_IDS.Count) Then
+            SOUND_IDS.Clear()
         Else
             For delIndex As Integer = pTDel.Count - 1 To 0 Step -1
-                SOUNDHEADERS.RemoveAt(pTDel(delIndex))
+                SOUND_IDS.RemoveAt(pTDel(delIndex))
             Next
         End If
     End Sub
@@ -772,7 +768,7 @@ Class MusicPlayer
     Private Shared PlayTexture As Texture
     Public Shared ShowHint As Boolean
     Public Shared Sub DisplayHelp(ByVal HelpString As String, ByVal Time As Integer)
-        SHOW_HELEPR = True
+        SHOW_HELPER = True
         HELPER_STRING = HelpString
         hStopWatch.Restart()
         ' Right after Restart the Milliseconds component is close to 0, so HINT_HIDE_AT lands
@@ -842,8 +838,8 @@ Class MusicPlayer
             ms_i = 25
         End If
         ' The help text stays up until hStopWatch passes HINT_HIDE_AT. On the first tick past it,
-        ' the help sound is stopped and SHOW_HELEPR is cleared, so the stop is sent only once.
-        If SHOW_HELEPR And HINT_HIDE_AT > hStopWatch.ElapsedMilliseconds Then
+        ' the help sound is stopped and SHOW_HELPER is cleared, so the stop is sent only once.
+        If SHOW_HELPER And HINT_HIDE_AT > hStopWatch.ElapsedMilliseconds Then
             Dim helpWidth As Single = Native.Function.Call(Of Single)("GET_STRING_WIDTH_WITH_STRING", "STRING", HELP_INPUT_1)
             Dim helpPos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(188.0F, HELPER_DRAW.PositionY))
             Native.Function.Call(OpenRPF("c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"), helpPos.X, 0.11, 0.25, 0.15, 100, 0, 0, 55)
@@ -860,10 +856,10 @@ Class MusicPlayer
                 .Draw()
             End With
         ElseIf hStopWatch.ElapsedMilliseconds > HINT_HIDE_AT Then
-            If SHOW_HELEPR Then
+            If SHOW_HELPER Then
                 Native.Function.Call("STOP_SOUND", SND_HANDLE)
             End If
-            SHOW_HELEPR = False
+            SHOW_HELPER = False
         End If
         If Native.Function.Call(Of Boolean)("HAS_SOUND_FINISHED", SND_HANDLE) Then
             Native.Function.Call("RELEASE_SOUND_ID", SND_HANDLE)
@@ -1034,11 +1030,11 @@ Class MusicPlayer
                     Hud_State = "hide"
                 End If
                 Native.Function.Call(OpenRPF("c44e81919a9600418d293c9b68d63239148870b513be8a92bfebc6b624448c92"), 0.5, 0.5, 1.0F, 1.0F, CInt(HUD_PLAYLIST_COLOR_OVERLAY.R), CInt(HUD_PLAYLIST_COLOR_OVERLAY.G), CInt(HUD_PLAYLIST_COLOR_OVERLAY.B), HUD_PLAYLIST_COLOR_OVERLAY_TRANSPARENCY)
-                If IntTex5 <> 0 Then
+                If BACKGROUND_TEX <> 0 Then
                     Dim bgPos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(HUD_BACKGROUND_X, HUD_BACKGROUND_Y))
                     Dim bgSize As Vector2 = ScreenPosition_ToScreenPercent(New PointF(HUD_BACKGROUND_WIDTH, HUD_BACKGROUND_HEIGHT))
                     HUD_Rotation += HUD_ROTATION_SPEED
-                    Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), IntTex5, bgPos.X, bgPos.Y, bgSize.X, bgSize.Y, HUD_Rotation, 255, 255, 255, HUD_BACKGROUND_TRANSPARENCY)
+                    Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), BACKGROUND_TEX, bgPos.X, bgPos.Y, bgSize.X, bgSize.Y, HUD_Rotation, 255, 255, 255, HUD_BACKGROUND_TRANSPARENCY)
                 End If
                 If L_A_TEX <> 0 Then
                     ' ANIM1_ALPHA counts down by 1 per tick from 32. At 0 the particle positions
@@ -1202,21 +1198,21 @@ Class MusicPlayer
                     Native.Function.Call("REMOVE_TXD", L_A_TXD)
                     L_A_TXD = 0
                 End If
-                If TXD_ltdtxd > 0 And Not ShowHint Then
-                    If IntTex5 <> -1 Then
-                        Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), IntTex5)
-                        IntTex5 = 0
+                If BACKGROUND_TXD > 0 And Not ShowHint Then
+                    If BACKGROUND_TEX <> -1 Then
+                        Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), BACKGROUND_TEX)
+                        BACKGROUND_TEX = 0
                     End If
-                    Native.Function.Call("REMOVE_TXD", TXD_ltdtxd)
-                    TXD_ltdtxd = 0
+                    Native.Function.Call("REMOVE_TXD", BACKGROUND_TXD)
+                    BACKGROUND_TXD = 0
                 End If
-                If LdTxd > 0 And Not ShowHint Then
-                    If IntTex2 <> -1 Then
-                        Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), IntTex2)
+                If SMALL_BUTTON_TXD > 0 And Not ShowHint Then
+                    If SMALL_BUTTON_TEX <> -1 Then
+                        Native.Function.Call(OpenRPF("e8b0ec6fcb298e733c1fd9be1ffd07fe7531f418bf43bc20700f4c8f3c213cc2"), SMALL_BUTTON_TEX)
                     End If
-                    Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), LdTxd)
-                    LdTxd = 0
-                    IntTex2 = 0
+                    Native.Function.Call(OpenRPF("8f6cdeb37994cdd2f140d480d014f6054345e99c116b57a3866df8b006bf8bf0"), SMALL_BUTTON_TXD)
+                    SMALL_BUTTON_TXD = 0
+                    SMALL_BUTTON_TEX = 0
                 End If
                 Dim titleWidth As Single = Native.Function.Call(Of Single)("GET_STRING_WIDTH", TitleDrawString.Text)
                 Dim titlePos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(TitleDrawString.PositionX, TitleDrawString.PositionY))
@@ -1378,21 +1374,20 @@ Class MusicPlayer
                         L_A_TEX2 = Native.Function.Call(Of Integer)("GET_TEXTURE", L_A_TXD, ANIM_TEX2)
                     End If
                 End If
-                If TXD_ltdtxd = 0 Then
+                If BACKGROUND_TXD = 0 Then
                     If IO.File.Exists(Environment.CurrentDirectory & "\pc\textures\" & HUD_PLAYLIST_BACKGROUND_TXD.ToLower() & ".wtd") Then
-                        TXD_ltdtxd = Native.Function.Call(Of Integer)("LOAD_TXD", HUD_PLAYLIST_BACKGROUND_TXD)
-                        IntTex5 = Native.Function.Call(Of Integer)("GET_TEXTURE", TXD_ltdtxd, HUD_PLAYLIST_BACKGROUND)
+                        BACKGROUND_TXD = Native.Function.Call(Of Integer)("LOAD_TXD", HUD_PLAYLIST_BACKGROUND_TXD)
+                        BACKGROUND_TEX = Native.Function.Call(Of Integer)("GET_TEXTURE", BACKGROUND_TXD, HUD_PLAYLIST_BACKGROUND)
                     End If
                 End If
-                If LdTxd = 0 Then
+                If SMALL_BUTTON_TXD = 0 Then
                     If IO.File.Exists(Environment.CurrentDirectory & "\pc\textures\" & HUD_SMALL_BUTTON_TXD.ToLower() & ".wtd") Then
-                        LdTxd = Native.Function.Call(Of Integer)("LOAD_TXD", HUD_SMALL_BUTTON_TXD)
-                        Dim texPtr As New GTA.Native.Pointer(GetType(Integer))
-                        If LdTxd <> -1 Then
-                            IntTex2 = Native.Function.Call(Of Integer)("GET_TEXTURE", LdTxd, HUD_SMALL_BUTTON)
+                        SMALL_BUTTON_TXD = Native.Function.Call(Of Integer)("LOAD_TXD", HUD_SMALL_BUTTON_TXD)
+                        If SMALL_BUTTON_TXD <> -1 Then
+                            SMALL_BUTTON_TEX = Native.Function.Call(Of Integer)("GET_TEXTURE", SMALL_BUTTON_TXD, HUD_SMALL_BUTTON)
                         End If
                     End If
-                ElseIf LdTxd > 0 And HUD_DRAW_SMALL Then
+                ElseIf SMALL_BUTTON_TXD > 0 And HUD_DRAW_SMALL Then
                     Dim buttonPos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(HUD_SMALL_BUTTON_X, HUD_SMALL_BUTTON_Y))
                     If Game.Mouse.Position.X > buttonPos.X - HUD_SMALL_BUTTON_WIDTH / 2.0F And Game.Mouse.Position.X < buttonPos.X + HUD_SMALL_BUTTON_WIDTH / 2.0F And Game.Mouse.Position.Y > buttonPos.Y - HUD_SMALL_BUTTON_HEIGHT / 2.0F And Game.Mouse.Position.Y < buttonPos.Y + HUD_SMALL_BUTTON_HEIGHT / 2.0F Then
                         If Game.Mouse.isButtonDown(MouseButtons.Left) Then
@@ -1414,7 +1409,7 @@ Class MusicPlayer
                             If HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET > F_Item_Y Then F_Item_Y = HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET
                         End If
                         Dim hoverButtonPos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(HUD_SMALL_BUTTON_X, HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET))
-                        Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), IntTex2, hoverButtonPos.X, hoverButtonPos.Y, HUD_SMALL_BUTTON_WIDTH, HUD_SMALL_BUTTON_HEIGHT, 0.0F, CInt(HUD_PLAYLIST_HOVER_COLOR.R), CInt(HUD_PLAYLIST_HOVER_COLOR.G), CInt(HUD_PLAYLIST_HOVER_COLOR.B), HUD_SMALL_BUTTON_TRANSPARENCY)
+                        Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), SMALL_BUTTON_TEX, hoverButtonPos.X, hoverButtonPos.Y, HUD_SMALL_BUTTON_WIDTH, HUD_SMALL_BUTTON_HEIGHT, 0.0F, CInt(HUD_PLAYLIST_HOVER_COLOR.R), CInt(HUD_PLAYLIST_HOVER_COLOR.G), CInt(HUD_PLAYLIST_HOVER_COLOR.B), HUD_SMALL_BUTTON_TRANSPARENCY)
                         hoverButtonPos = Nothing
                     Else
                         If HUD_HINT_DIRECTION Then
@@ -1423,7 +1418,7 @@ Class MusicPlayer
                             If HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET > F_Item_Y Then F_Item_Y = HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET
                         End If
                         Dim idleButtonPos As Vector2 = ScreenPosition_ToScreenPercent(New PointF(HUD_SMALL_BUTTON_X, HUD_SMALL_BUTTON_Y + HUD_HINT_Y_OFFSET))
-                        Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), IntTex2, idleButtonPos.X, idleButtonPos.Y, HUD_SMALL_BUTTON_WIDTH, HUD_SMALL_BUTTON_HEIGHT, 0.0F, 255, 255, 255, HUD_SMALL_BUTTON_TRANSPARENCY)
+                        Native.Function.Call(OpenRPF("2aa7f8dc11c4d13b1876f246b9071e1e1266edbd99cbc23c9493577faa2b8ac3"), SMALL_BUTTON_TEX, idleButtonPos.X, idleButtonPos.Y, HUD_SMALL_BUTTON_WIDTH, HUD_SMALL_BUTTON_HEIGHT, 0.0F, 255, 255, 255, HUD_SMALL_BUTTON_TRANSPARENCY)
                         idleButtonPos = Nothing
                     End If
                     buttonPos = Nothing
@@ -1645,12 +1640,12 @@ Class MusicPlayer
     Public Shared IS_DEAD As Boolean = False
     Public F_Item_Y As Integer = 0
     Private HELPER_DRAW As New Global_Values.DrawString
-    Private Shared SHOW_HELEPR As Boolean
+    Private Shared SHOW_HELPER As Boolean
     Private Shared HELPER_STRING As String
     Private Shared HINT_HIDE_AT As Integer
     Private Shared hStopWatch As New Stopwatch
     Private MOUSE_HOVERING As Boolean = False
-    Private Shared SOUNDHEADERS As New ObjectModel.Collection(Of Integer)
+    Private Shared SOUND_IDS As New ObjectModel.Collection(Of Integer)
     Private p_State As Boolean = False
     Private s_State As Boolean = False
     Private f_State As Boolean = False
