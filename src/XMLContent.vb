@@ -368,12 +368,11 @@ Public Class XMLContent
 
             If (reader.Depth = 1) Then
                 If Not (reader.LocalName = "") Then
-                    manager.Add(reader.LocalName)
                     sName = reader.LocalName.ToUpper
                 End If
             ElseIf (reader.Depth = 2) And Not reader.Value.ToString = "" Then
-                ' Every tag name, and each value with its tag, seen since the last SOUND or TITLE
-                ' is remembered, and a tag's value already in that set is dropped before dispatch.
+                ' Each value with its tag, seen since the last SOUND or TITLE, is remembered, and a
+                ' tag's value already in that set is dropped before dispatch.
                 ' After a TITLE, TIME 120 followed by LENGHT 120 stores both.
                 If Not manager.Contains(sName & ":" & reader.Value.ToString) Then
                     manager.Add(sName & ":" & reader.Value.ToString)
